@@ -1,0 +1,8 @@
+Partial Class DBPanel
+    Inherits System.Windows.Forms.Panel
+
+    Private Sub InitializeComponent()
+
+    End Sub
+
+End Class

@@ -1,0 +1,75 @@
+Imports System.Threading
+Imports VBGraphics2.Scenegraph
+
+Public Class DBPanel
+
+    ''' <summary>
+    ''' Off-screen bitmap that each frame is drawn into. It is rebuilt whenever the panel is
+    ''' resized.
+    ''' </summary>
+    Private backBuffer As Bitmap
+    Private backBufferGraphics As Graphics
+    Private framesPerSecond As Integer
+    Private paintInterval As Integer
+    Private paintThread As Thread
+    Public rc As RenderContext
+
+    Public Property root As SGNode
+
+    Public Sub stopThread()
+        paintThread.Abort()
+        paintThread = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Runs forever, painting one frame per pass. Ticks are 100 ns, so dividing by 10000 gives
+    ''' milliseconds. For example, with paintInterval at 40 and a frame taking 15 ms, it sleeps
+    ''' 25 ms.
+    ''' </summary>
+    Public Sub paintControl()
+        Dim stTime, elapsed, interval As Long
+        Do
+            stTime = DateTime.Now.Ticks
+            ' The lock on Me is shared with DBPanel_Paint, so a frame and a Paint-event clear
+            ' never use backBufferGraphics at the same time.
+            System.Threading.Monitor.Enter(Me)
+            PaintIt()
+            System.Threading.Monitor.Exit(Me)
+
+            elapsed = (DateTime.Now.Ticks - stTime) / 10000
+            interval = paintInterval - elapsed
+            If interval > 1 Then
+                Thread.Sleep(interval)
+            End If
+        Loop
+    End Sub
+
+
+    ''' <summary>
+    ''' Draws the frame into backBuffer and then copies it to the screen in one DrawImage call.
+    ''' This needs root set and the buffer already built by a size change.
+    ''' </summary>
+    Public Sub PaintIt()
+        Dim g As Graphics = CreateGraphics()
+        backBufferGraphics.FillRectangle(New SolidBrush(Color.Wheat), 0, 0, Width, Height)
+        root.paint(backBufferGraphics, New RenderContext)
+        g.DrawImage(backBuffer, 0, 0)
+    End Sub
+
+
+    Private Sub DBPanel_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Sized to the current panel and made compatible with the screen's Graphics.
+        backBuffer = New Bitmap(Width, Height, CreateGraphics)
+        backBufferGraphics = Graphics.FromImage(backBuffer)
+    End Sub
+
+    Private Sub DBPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+
+        System.Threading.Monitor.Enter(Me)
+        e.Graphics.Clear(BackColor)
+        backBufferGraphics.Clear(BackColor)
+        System.Threading.Monitor.Exit(Me)
+
+    End Sub
+
+End Class
