@@ -16,6 +16,26 @@ Public Class DBPanel
 
     Public Property root As SGNode
 
+    ''' <summary>
+    ''' Paints framesPerSecond frames a second, one every paintInterval milliseconds.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        framesPerSecond = 25
+        paintInterval = 1000 \ framesPerSecond
+        AddHandler SizeChanged, AddressOf DBPanel_SizeChanged
+        AddHandler Paint, AddressOf DBPanel_Paint
+    End Sub
+
+    ''' <summary>
+    ''' Starts the background thread that runs paintControl.
+    ''' </summary>
+    Public Sub startThread()
+        paintThread = New Thread(AddressOf paintControl)
+        paintThread.IsBackground = True
+        paintThread.Start()
+    End Sub
+
     Public Sub stopThread()
         paintThread.Abort()
         paintThread = Nothing

@@ -18,8 +18,30 @@ Public Class Form1
     Dim textRoot As SGNode
     Dim imagesRoot As SGNode
 
+    ''' <summary>
+    ''' Builds the four pages, shows the Arcs page of the first tab, and wires the panel's mouse,
+    ''' the tab strip and the form's own events to their handlers.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        arcsRoot = TabPages.Arcs.createPage()
+        textRoot = TabPages.Text.createPage()
+        linesRoot = TabPages.Lines.createPage()
+        imagesRoot = TabPages.Images.createPage()
+        Panel1.root = arcsRoot
+        AddHandler Panel1.MouseDown, AddressOf PanelOnMouseDown
+        AddHandler Panel1.MouseMove, AddressOf PanelOnMouseMove
+        AddHandler TabControl1.SelectedIndexChanged, AddressOf TabControlIndexChanged
+        AddHandler Closed, AddressOf Form1_Closed
+        AddHandler Paint, AddressOf Form1_Paint
+    End Sub
+
     <STAThread()> Shared Sub Main()
-        Thread.CurrentThread.ApartmentState = ApartmentState.STA
+        ' <STAThread()> has already made this thread STA; Mono throws when a started thread's
+        ' apartment is set again, so it is set only where it differs.
+        If Thread.CurrentThread.GetApartmentState() <> ApartmentState.STA Then
+            Thread.CurrentThread.ApartmentState = ApartmentState.STA
+        End If
         Application.Run(New Form1)
     End Sub
 

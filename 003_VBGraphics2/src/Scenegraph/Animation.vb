@@ -26,6 +26,16 @@ Public Class Animator
     ''' </summary>
     Private okToRun As Boolean
 
+    ''' <summary>
+    ''' Steps item on a background thread of its own, 100 ms apart unless sleepTime is set.
+    ''' </summary>
+    Public Sub New(ByVal item As SGBasic)
+        Me.item = item
+        stepThread = New Thread(AddressOf animationLoop)
+        stepThread.IsBackground = True
+        _sleepTime = 100
+    End Sub
+
     Public Sub animationLoop()
         Do While okToRun
             item.stepIt()
