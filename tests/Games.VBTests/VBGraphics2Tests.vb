@@ -5,7 +5,11 @@ Imports VBGraphics2
 Imports VBGraphics2.Scenegraph
 Imports VBGraphics2.Visuals
 
-' The tests never close a Form1: its Closed handler kills the process.
+' WinForms and GDI+ under Mono take no part in parallel tests.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' No test shows a Form1 in the test host: its Load starts a paint thread that would draw beside the
+' tests, and its Closed handler kills the process.
 Public Class VBGraphics2Tests
 
     ''' <summary>
@@ -48,17 +52,35 @@ Public Class VBGraphics2Tests
         Return CType(page.children(section), SGNode).children(child).visual
     End Function
 
-    Private Shared Sub Raise(ByVal control As Control, ByVal handler As String, ByVal button As MouseButtons, ByVal x As Integer, ByVal y As Integer)
-        GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {New MouseEventArgs(button, 1, x, y, 0)})
+    ''' <summary>
+    ''' Raises a control's event as Windows Forms does, through its protected On method.
+    ''' </summary>
+    Private Shared Sub Raise(ByVal control As Control, ByVal onEvent As String, ByVal args As EventArgs)
+        control.GetType().GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {args})
+    End Sub
+
+    Private Shared Sub Drag(ByVal form As Form1, ByVal onEvent As String, ByVal button As MouseButtons, ByVal x As Integer, ByVal y As Integer)
+        Raise(form.Panel1, onEvent, New MouseEventArgs(button, 1, x, y, 0))
+    End Sub
+
+    Private Shared Sub ClickTab(ByVal form As Form1, ByVal index As Integer)
+        form.TabControl1.SelectedIndex = index
+        Raise(form.TabControl1, "OnSelectedIndexChanged", EventArgs.Empty)
     End Sub
 
     <Fact>
     Public Sub WindowOpensWithFourTabsOnTheArcsPage()
+        Using program As Process = Process.Start(New ProcessStartInfo("mono", GetType(Form1).Assembly.Location) With {.UseShellExecute = False})
+            Dim search As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool search --sync --name ^Form1$") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            search.WaitForExit()
+            Dim opened As Boolean = search.ExitCode = 0
+            program.Kill()
+            Assert.True(opened, "no Form1 window")
+        End Using
         Dim form As New Form1
-        form.Show()
-        Application.DoEvents()
-        Assert.True(form.Panel1.Visible)
         Assert.Equal({"Arcs", "Text", "Lines", "Images"}, form.TabControl1.TabPages.Cast(Of TabPage).Select(Function(t) t.Text))
+        Assert.Equal(DockStyle.Top, form.TabControl1.Dock)
+        Assert.Equal(DockStyle.Fill, form.Panel1.Dock)
         Assert.IsType(Of SGVAnimatedBezier)(VisualOf(form.Panel1.root, 0, 0))
     End Sub
 
@@ -87,13 +109,12 @@ Public Class VBGraphics2Tests
     <Fact>
     Public Sub TabsSwitchToTheTextLinesAndImagesPages()
         Dim form As New Form1
-        form.Show()
-        form.TabControl1.SelectedIndex = 1
+        ClickTab(form, 1)
         Dim bmp As Bitmap = Render(form.Panel1.root)
         Assert.IsType(Of SGVDemoText)(VisualOf(form.Panel1.root, 0, 0))
         AssertHas(ColorsIn(bmp, New Rectangle(5, 5, 707, 444)), Color.Black)
 
-        form.TabControl1.SelectedIndex = 2
+        ClickTab(form, 2)
         bmp = Render(form.Panel1.root)
         AssertHas(ColorsIn(bmp, TopLeft), Color.Black)
         AssertHas(ColorsIn(bmp, TopRight), Color.Black)
@@ -101,25 +122,25 @@ Public Class VBGraphics2Tests
         Assert.All(ColorsIn(bmp, BottomRight), Sub(c) Assert.Equal(Color.Wheat.ToArgb(), c.ToArgb()))
 
         ' The blank placeholder is drawn at its size, twice its size and rotated.
-        form.TabControl1.SelectedIndex = 3
+        ClickTab(form, 3)
         Dim white As Integer = ColorsIn(Render(form.Panel1.root), New Rectangle(5, 5, 707, 444)).Where(Function(c) c.ToArgb() = Color.White.ToArgb()).Count()
         Assert.InRange(white, 120 * 90 * 5.5, 120 * 90 * 6.5)
 
-        form.TabControl1.SelectedIndex = 0
+        ClickTab(form, 0)
         Assert.IsType(Of SGVAnimatedBezier)(VisualOf(form.Panel1.root, 0, 0))
     End Sub
 
     <Fact>
     Public Sub LeftDragPansAndRightDragZoomsByTheXRatio()
         Dim form As New Form1
-        Raise(form.Panel1, "OnMouseDown", MouseButtons.Left, 100, 50)
-        Raise(form.Panel1, "OnMouseMove", MouseButtons.Left, 130, 40)
+        Drag(form, "OnMouseDown", MouseButtons.Left, 100, 50)
+        Drag(form, "OnMouseMove", MouseButtons.Left, 130, 40)
         Assert.Equal({1.0F, 0, 0, 1.0F, 30.0F, -10.0F}, form.Panel1.root.transform.Elements)
 
-        Raise(form.Panel1, "OnMouseDown", MouseButtons.Right, 200, 0)
-        Raise(form.Panel1, "OnMouseMove", MouseButtons.Right, 300, 0)
+        Drag(form, "OnMouseDown", MouseButtons.Right, 200, 0)
+        Drag(form, "OnMouseMove", MouseButtons.Right, 300, 0)
         Assert.Equal({1.5F, 0, 0, 1.5F, 30.0F, -10.0F}, form.Panel1.root.transform.Elements)
-        Raise(form.Panel1, "OnMouseMove", MouseButtons.Right, 0, 0)
+        Drag(form, "OnMouseMove", MouseButtons.Right, 0, 0)
         Assert.Equal({1.5F, 0, 0, 1.5F, 30.0F, -10.0F}, form.Panel1.root.transform.Elements)
     End Sub
 
