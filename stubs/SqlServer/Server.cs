@@ -133,15 +133,16 @@ namespace SqlServerStandIn
         static void Send(Stream stream, byte[] reply)
         {
             byte packetId = 1;
-            for (int offset = 0; offset < reply.Length || offset == 0; offset += 4088)
+            int offset = 0;
+            do
             {
                 int size = Math.Min(4088, reply.Length - offset);
-                bool last = offset + size >= reply.Length;
+                bool last = offset + size == reply.Length;
                 byte[] header = { 0x04, (byte)(last ? 0x01 : 0x00), (byte)((size + 8) >> 8), (byte)(size + 8), 0, 0, packetId++, 0 };
                 stream.Write(header, 0, 8);
                 stream.Write(reply, offset, size);
-                if (last) break;
-            }
+                offset += size;
+            } while (offset < reply.Length);
         }
 
         /// <summary>VERSION 15.0.2000 and ENCRYPTION 2 (not supported), so the login comes in clear.</summary>

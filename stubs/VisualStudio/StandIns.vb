@@ -163,6 +163,10 @@ Public Class StandInToolBoxTab
         toolBox.Tabs.Remove(Me)
     End Sub
 
+    ''' <summary>
+    ''' ToolBoxItems.Add: keeps the item's name and text. The macros don't use the item that Add
+    ''' returns, so none is made.
+    ''' </summary>
     Public Function Add(ByVal Name As String, ByVal Data As Object, ByVal Format As vsToolBoxItemFormat) As ToolBoxItem
         Items.Add(New KeyValuePair(Of String, String)(Name, CStr(Data)))
         Return Nothing
