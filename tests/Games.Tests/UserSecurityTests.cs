@@ -9,6 +9,7 @@ namespace CyleNor.Security.Tests
 {
     public class UserSecurityTests
     {
+        // Starts the stand-in, and points the event log at the run's folder, before UserSecurity is made.
         readonly Server server = StandIn.Server;
         readonly UserSecurity security = new UserSecurity();
 
