@@ -7,6 +7,7 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
@@ -190,9 +191,8 @@ namespace SqlServerStandIn
                 r.ReadByte();
                 parameters[name] = ReadValue(r);
             }
-            var call = new StringBuilder(procedure + "(");
-            foreach (var p in parameters) call.Append((call[call.Length - 1] == '(' ? "" : ", ") + p.Key + "=" + p.Value);
-            Console.WriteLine(call + ") -> " + Run(procedure, parameters, w));
+            string call = procedure + "(" + string.Join(", ", parameters.Select(p => p.Key + "=" + p.Value)) + ")";
+            Console.WriteLine(call + " -> " + Run(procedure, parameters, w));
         }
 
         static object ReadValue(BinaryReader r)
