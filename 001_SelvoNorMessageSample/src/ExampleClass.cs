@@ -61,8 +61,14 @@ namespace SelvoNor.MessageSample
 				myInsertQuery.Parameters["@AppSpecific"].Value = iAppSpecific;
 
 				thisConnection.Open();
-				myInsertQuery.ExecuteNonQuery();
-				thisConnection.Close();
+				try
+				{
+					myInsertQuery.ExecuteNonQuery();
+				}
+				finally
+				{
+					thisConnection.Close();
+				}
 
 			}
 			catch (SqlException e)

@@ -100,9 +100,9 @@ namespace CyleNor.Security
                     Value = sUsername
                 };
                 command.Parameters.Add(parameter);
-                // CloseConnection makes closing the reader also close the connection, which is why
-                // the finally block only disposes the command. SingleRow limits the read to the
-                // first matching row.
+                // CloseConnection makes closing the reader also close the connection; the finally
+                // block closes it as well, for when executing or reading throws. SingleRow limits
+                // the read to the first matching row.
                 SqlDataReader reader = command.ExecuteReader(CommandBehavior.CloseConnection | CommandBehavior.SingleRow);
                 if (reader.Read())
                 {
@@ -130,6 +130,7 @@ namespace CyleNor.Security
             finally
             {
                 command.Dispose();
+                connection.Close();
             }
         }
 

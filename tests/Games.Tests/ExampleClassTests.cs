@@ -1,4 +1,5 @@
 using System;
+using System.Configuration;
 using Games.Tests;
 using SelvoNor.Interface;
 using SqlServerStandIn;
@@ -43,17 +44,23 @@ namespace SelvoNor.MessageSample.Tests
         }
 
         [Fact]
-        public void SqlErrorAbove16GivesFailAndAnErrorEntry()
+        public void SqlErrorAbove16GivesFailAndAnErrorEntryAndFreesTheConnection()
         {
-            var handler = new ExampleClass();
             server.Procedures.Remove("usp_insert_webmessageorder");
             try
             {
-                WebMessageReturn result = WebMessageReturn.SUCCESS;
-                string entry = Assert.Single(StandIn.NewEntries(() => result = handler.Process("Order 5", "a washer", 11)));
+                // With a pool of one connection, the second call gets it only if the first gave it back.
+                object result = null;
+                string[] entries = StandIn.NewEntries(() => result = StandIn.WithSetting("SqlConnection", ConfigurationManager.AppSettings["SqlConnection"] + ";Max Pool Size=1", () =>
+                {
+                    var handler = new ExampleClass();
+                    handler.Process("Order 5", "a washer", 11);
+                    return handler.Process("Order 6", "a nut", 12);
+                }));
                 Assert.Equal(WebMessageReturn.FAIL, result);
-                Assert.Contains("EntryType: 1", entry);
-                Assert.Contains("Could not find stored procedure 'usp_insert_webmessageorder'", entry);
+                Assert.Equal(2, entries.Length);
+                Assert.All(entries, entry => Assert.Contains("EntryType: 1", entry));
+                Assert.All(entries, entry => Assert.Contains("Could not find stored procedure 'usp_insert_webmessageorder'", entry));
             }
             finally
             {
