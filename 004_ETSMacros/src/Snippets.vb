@@ -57,9 +57,9 @@ Public Module Snippets
         End Try
 
         Try
-            ' Each child of the document's first node becomes one text item, named by its Name
+            ' Each child of the document's root element becomes one text item, named by its Name
             ' attribute; a node without that attribute throws and lands in the Catch below.
-            For Each node In doc.ChildNodes(0)
+            For Each node In doc.DocumentElement
                 With toolBoxTab.ToolBoxItems
                     ' Cuts the first 9 and last 3 characters: a 20-character InnerXml keeps
                     ' characters 10 to 20 (11 characters), then drops the final 3, leaving 8.

@@ -106,6 +106,13 @@ Public Class ETSMacrosTests
     End Sub
 
     <Fact>
+    Public Sub SnippetFileWithAnXmlDeclarationIsInstalled()
+        Dim shown As Integer
+        Assert.Empty(RunMacro(FolderWith("<?xml version=""1.0""?><Snippets><Snippet Name=""If""><![CDATA[If x Then]]></Snippet></Snippets>"), "SetupSnippets", shown))
+        Assert.Equal({"If"}, Assert.Single(site.DTE.ToolBox.Tabs).Items.Select(Function(i) i.Key))
+    End Sub
+
+    <Fact>
     Public Sub StopDebuggingEndsTheMacroAndTheHostGoesOn()
         Dim shown As Integer
         Assert.Empty(RunMacro(AppDomain.CurrentDomain.BaseDirectory, "StopDebugging", shown))
