@@ -50,11 +50,14 @@ Public Class DBPanel
         Dim stTime, elapsed, interval As Long
         Do
             stTime = DateTime.Now.Ticks
-            ' The lock on Me is shared with DBPanel_Paint, so a frame and a Paint-event clear
-            ' never use backBufferGraphics at the same time.
+            ' The lock on Me is shared with DBPanel_Paint and DBPanel_SizeChanged, so a frame, a
+            ' Paint-event clear and a buffer swap never use backBufferGraphics at the same time.
             System.Threading.Monitor.Enter(Me)
-            PaintIt()
-            System.Threading.Monitor.Exit(Me)
+            Try
+                PaintIt()
+            Finally
+                System.Threading.Monitor.Exit(Me)
+            End Try
 
             elapsed = (DateTime.Now.Ticks - stTime) / 10000
             interval = paintInterval - elapsed
@@ -71,16 +74,34 @@ Public Class DBPanel
     ''' </summary>
     Public Sub PaintIt()
         Dim g As Graphics = CreateGraphics()
-        backBufferGraphics.FillRectangle(New SolidBrush(Color.Wheat), 0, 0, Width, Height)
+        Dim wheat As New SolidBrush(Color.Wheat)
+        backBufferGraphics.FillRectangle(wheat, 0, 0, Width, Height)
         root.paint(backBufferGraphics, New RenderContext)
         g.DrawImage(backBuffer, 0, 0)
+        wheat.Dispose()
+        g.Dispose()
     End Sub
 
 
     Private Sub DBPanel_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Sized to the current panel and made compatible with the screen's Graphics.
-        backBuffer = New Bitmap(Width, Height, CreateGraphics)
-        backBufferGraphics = Graphics.FromImage(backBuffer)
+        ' Sized to the current panel and made compatible with the screen's Graphics. The swap
+        ' holds the lock on Me, so a frame never draws into a buffer being replaced; the old
+        ' buffer is then disposed.
+        Dim oldBuffer As Bitmap = backBuffer
+        Dim oldBufferGraphics As Graphics = backBufferGraphics
+        Dim screen As Graphics = CreateGraphics()
+        System.Threading.Monitor.Enter(Me)
+        Try
+            backBuffer = New Bitmap(Width, Height, screen)
+            backBufferGraphics = Graphics.FromImage(backBuffer)
+        Finally
+            System.Threading.Monitor.Exit(Me)
+        End Try
+        screen.Dispose()
+        If Not oldBuffer Is Nothing Then
+            oldBufferGraphics.Dispose()
+            oldBuffer.Dispose()
+        End If
     End Sub
 
     Private Sub DBPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
