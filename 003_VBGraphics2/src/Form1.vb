@@ -56,8 +56,9 @@ Public Class Form1
             ' Horizontal zoom ratio from the press point. For example, a press at x = 200 and
             ' a move to x = 300 gives a factor of 1.5.
             Dim scaleFactor As Single = e.X / pressWinX
-            ' A factor of zero would collapse the scene, so a move to x = 0 is ignored.
-            If scaleFactor <> 0 Then
+            ' A factor of zero would collapse the scene and a press at x = 0 gives no ratio, so
+            ' both are ignored.
+            If scaleFactor <> 0 And pressWinX <> 0 Then
                 Panel1.root.transform = startInteractionTransform.Clone()
                 Panel1.root.transform.Scale(scaleFactor, scaleFactor)
             End If

@@ -142,6 +142,10 @@ Public Class VBGraphics2Tests
         Assert.Equal({1.5F, 0, 0, 1.5F, 30.0F, -10.0F}, form.Panel1.root.transform.Elements)
         Drag(form, "OnMouseMove", MouseButtons.Right, 0, 0)
         Assert.Equal({1.5F, 0, 0, 1.5F, 30.0F, -10.0F}, form.Panel1.root.transform.Elements)
+        ' A press at the panel's left edge gives no ratio.
+        Drag(form, "OnMouseDown", MouseButtons.Right, 0, 0)
+        Drag(form, "OnMouseMove", MouseButtons.Right, 300, 0)
+        Assert.Equal({1.5F, 0, 0, 1.5F, 30.0F, -10.0F}, form.Panel1.root.transform.Elements)
     End Sub
 
     ''' <summary>
@@ -171,6 +175,20 @@ Public Class VBGraphics2Tests
         Assert.Equal({1.0F, 0, 0, 1.0F, 5.0F, 5.0F}, sibling.seen)
         Assert.True(rc.transform.IsIdentity)
         Assert.Equal({1.0F, 0, 0, 1.0F, 15.0F, 15.0F}, innerNode.computeGlobalCoordinateFrame().Elements)
+        ' Scaling the section scales the inner node's offset with it.
+        section.transform.Scale(2, 2)
+        section.paint(Graphics.FromImage(New Bitmap(1, 1)), rc)
+        Assert.Equal({2.0F, 0, 0, 2.0F, 25.0F, 25.0F}, inner.seen)
+        Assert.Equal({2.0F, 0, 0, 2.0F, 25.0F, 25.0F}, innerNode.computeGlobalCoordinateFrame().Elements)
+    End Sub
+
+    <Fact>
+    Public Sub PanelPaintsAfterAResizeAndFreesItsLockWhenAFrameFails()
+        Dim panel As New DBPanel With {.Size = New Size(60, 40), .root = New SGNode}
+        panel.PaintIt()
+        panel.root = Nothing
+        Assert.Throws(Of NullReferenceException)(AddressOf panel.paintControl)
+        Assert.False(Monitor.IsEntered(panel))
     End Sub
 
     ''' <summary>

@@ -37,9 +37,10 @@ Public Class SGNode
     Public Sub paint(ByRef g As Graphics, ByRef rc As RenderContext)
         Dim item As SGNode
         Dim saveTransform As Matrix = rc.transform.Clone
-        ' Append puts this node's transform after the inherited one, so nested translations add
-        ' up: a section at (5,5) holding a node at (10,10) draws its visual at (15,15).
-        rc.transform.Multiply(transform, MatrixOrder.Append)
+        ' Prepend applies this node's transform ahead of the inherited one, so a child's offsets
+        ' are scaled and rotated with its parents, and nested translations add up: a section at
+        ' (5,5) holding a node at (10,10) draws its visual at (15,15).
+        rc.transform.Multiply(transform, MatrixOrder.Prepend)
         If Not visual Is Nothing Then visual.paint(g, rc)
         For Each item In children
             ' Children paint in insertion order, so later ones draw over earlier ones and over
@@ -53,9 +54,9 @@ Public Class SGNode
     Public Function computeGlobalCoordinateFrame() As Matrix
         Dim temp As Matrix
         temp = transform.Clone
-        ' Recurses to the root, combining each parent's global frame ahead of the local transform,
+        ' Recurses to the root, applying the local transform ahead of each parent's global frame,
         ' the same composition paint builds.
-        If Not parent Is Nothing Then temp.Multiply(parent.computeGlobalCoordinateFrame, MatrixOrder.Prepend)
+        If Not parent Is Nothing Then temp.Multiply(parent.computeGlobalCoordinateFrame, MatrixOrder.Append)
         computeGlobalCoordinateFrame = temp
     End Function
 
@@ -99,7 +100,9 @@ Public Class SGVisual
         g.Transform = rc.transform
 
         ' Actual paint code goes here.
-        g.DrawRectangle(New Pen(Color.Green), New Rectangle(100, 100, 50, 15))
+        Dim pen As New Pen(Color.Green)
+        g.DrawRectangle(pen, New Rectangle(100, 100, 50, 15))
+        pen.Dispose()
 
         g.Transform = saveTransform
     End Sub
@@ -114,7 +117,7 @@ Public Class SGVisual
     End Sub
 
     Public Function getLocalBounds() As Rectangle
-        Return getLocalBounds
+        Return localBounds
     End Function
 
 End Class

@@ -111,9 +111,13 @@ Public Class SGVEllipse
 
     Protected Overrides Sub draw(ByVal g As Graphics)
         If Not filled Then
-            g.DrawEllipse(New Pen(color), bounds)
+            Using pen As New Pen(color)
+                g.DrawEllipse(pen, bounds)
+            End Using
         ElseIf brush Is Nothing Then
-            g.FillEllipse(New SolidBrush(color), bounds)
+            Using fill As New SolidBrush(color)
+                g.FillEllipse(fill, bounds)
+            End Using
         Else
             g.FillEllipse(brush, bounds)
         End If
@@ -141,7 +145,9 @@ Public Class SGVArc
 
     Protected Overrides Sub draw(ByVal g As Graphics)
         If pen Is Nothing Then
-            g.DrawArc(New Pen(color), bounds, startAngle, sweepAngle)
+            Using colorPen As New Pen(color)
+                g.DrawArc(colorPen, bounds, startAngle, sweepAngle)
+            End Using
         Else
             g.DrawArc(pen, bounds, startAngle, sweepAngle)
         End If
@@ -167,7 +173,9 @@ Public Class SGVSpline
     End Sub
 
     Protected Overrides Sub draw(ByVal g As Graphics)
-        g.DrawCurve(New Pen(color), points)
+        Using pen As New Pen(color)
+            g.DrawCurve(pen, points)
+        End Using
     End Sub
 
 End Class
@@ -192,7 +200,9 @@ Public Class SGVAnimatedBezier
 
     Protected Overrides Sub draw(ByVal g As Graphics)
         Dim swing As Single = CSng(90 * Math.Sin(phase))
-        g.DrawBezier(New Pen(brush, 6), 0, 100, 110, 100 - swing, 220, 100 + swing, 330, 100)
+        Using pen As New Pen(brush, 6)
+            g.DrawBezier(pen, 0, 100, 110, 100 - swing, 220, 100 + swing, 330, 100)
+        End Using
     End Sub
 
 End Class
@@ -211,6 +221,7 @@ Public Class SGVDemoText
         For Each f As Font In fonts
             g.DrawString(f.FontFamily.Name & ", " & f.SizeInPoints & " points, " & f.Style.ToString(), f, Brushes.Black, 10, y)
             y += f.GetHeight(g) + 10
+            f.Dispose()
         Next
     End Sub
 
