@@ -51,11 +51,11 @@ namespace CyleNor.Security
                 this.cLog = new EventLog();
                 this.cLog.Source = this.sEventSource;
             }
-            catch (Exception expression1)
+            catch (Exception ex)
             {
                 // Records the exception in the Visual Basic runtime's Err state and then clears
                 // it, so the failure is swallowed.
-                ProjectData.SetProjectError(expression1);
+                ProjectData.SetProjectError(ex);
                 this.cLog = null;
                 ProjectData.ClearProjectError();
             }
@@ -69,9 +69,9 @@ namespace CyleNor.Security
                 // if Close throws, for example when cLog was already null.
                 this.cLog.Close();
             }
-            catch (Exception expression1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(expression1);
+                ProjectData.SetProjectError(ex);
                 this.cLog = null;
                 ProjectData.ClearProjectError();
             }
@@ -95,11 +95,11 @@ namespace CyleNor.Security
                 command.CommandText = "usp_get_user_info";
                 // The username is sent as a typed 64-character NVarChar parameter instead of being
                 // placed in the command text.
-                SqlParameter parameter = new SqlParameter("@username", SqlDbType.NVarChar, 0x40) {
+                SqlParameter usernameParameter = new SqlParameter("@username", SqlDbType.NVarChar, 0x40) {
                     Direction = ParameterDirection.Input,
                     Value = sUsername
                 };
-                command.Parameters.Add(parameter);
+                command.Parameters.Add(usernameParameter);
                 // CloseConnection makes closing the reader also close the connection; the finally
                 // block closes it as well, for when executing or reading throws. SingleRow limits
                 // the read to the first matching row.
@@ -120,12 +120,11 @@ namespace CyleNor.Security
                 }
                 reader.Close();
             }
-            catch (Exception expression1)
+            catch (Exception ex)
             {
                 // Rethrown to the caller; nothing is written to the event log for database errors.
-                ProjectData.SetProjectError(expression1);
-                Exception expression = expression1;
-                throw expression;
+                ProjectData.SetProjectError(ex);
+                throw ex;
             }
             finally
             {
@@ -145,9 +144,9 @@ namespace CyleNor.Security
                     this.cLog.WriteEntry(sMessage, EventLogEntryType.Error);
                 }
             }
-            catch (Exception expression1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(expression1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
         }
@@ -161,9 +160,9 @@ namespace CyleNor.Security
                     this.cLog.WriteEntry(sMessage, EventLogEntryType.Information);
                 }
             }
-            catch (Exception expression1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(expression1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
         }
@@ -178,9 +177,9 @@ namespace CyleNor.Security
                     this.cLog.WriteEntry(sMessage, EventLogEntryType.Warning);
                 }
             }
-            catch (Exception expression1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(expression1);
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
         }
@@ -202,30 +201,29 @@ namespace CyleNor.Security
                 command.CommandTimeout = 15;
                 command.Connection = connection;
                 command.CommandText = "usp_validate_user_login";
-                SqlParameter parameter = new SqlParameter("@username", SqlDbType.NVarChar, 0x40) {
+                SqlParameter usernameParameter = new SqlParameter("@username", SqlDbType.NVarChar, 0x40) {
                     Direction = ParameterDirection.Input,
                     Value = sUsername
                 };
-                command.Parameters.Add(parameter);
-                SqlParameter parameter2 = new SqlParameter("@password", SqlDbType.NVarChar, 0x40) {
+                command.Parameters.Add(usernameParameter);
+                SqlParameter passwordParameter = new SqlParameter("@password", SqlDbType.NVarChar, 0x40) {
                     Direction = ParameterDirection.Input,
                     Value = sPassword
                 };
-                command.Parameters.Add(parameter2);
+                command.Parameters.Add(passwordParameter);
                 // ReturnValue direction captures the procedure's RETURN status, which is filled in
                 // only after ExecuteNonQuery completes.
-                SqlParameter parameter3 = new SqlParameter("@return", SqlDbType.Int) {
+                SqlParameter returnParameter = new SqlParameter("@return", SqlDbType.Int) {
                     Direction = ParameterDirection.ReturnValue
                 };
-                command.Parameters.Add(parameter3);
+                command.Parameters.Add(returnParameter);
                 command.ExecuteNonQuery();
-                functionReturnValue = (LoginReturnCode) Conversions.ToInteger(parameter3.Value);
+                functionReturnValue = (LoginReturnCode) Conversions.ToInteger(returnParameter.Value);
             }
-            catch (Exception expression1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(expression1);
-                Exception expression = expression1;
-                throw expression;
+                ProjectData.SetProjectError(ex);
+                throw ex;
             }
             finally
             {
