@@ -42,9 +42,8 @@ Public Class DBPanel
     End Sub
 
     ''' <summary>
-    ''' Runs forever, painting one frame per pass. Ticks are 100 ns, so dividing by 10000 gives
-    ''' milliseconds. For example, with paintInterval at 40 and a frame taking 15 ms, it sleeps
-    ''' 25 ms.
+    ''' Runs forever, painting one frame per pass, and sleeps what is left of paintInterval. For
+    ''' example, with paintInterval at 40 and a frame taking 15 ms, it sleeps 25 ms.
     ''' </summary>
     Public Sub paintControl()
         Dim stTime, elapsed, interval As Long
@@ -59,7 +58,7 @@ Public Class DBPanel
                 System.Threading.Monitor.Exit(Me)
             End Try
 
-            elapsed = (DateTime.Now.Ticks - stTime) / 10000
+            elapsed = (DateTime.Now.Ticks - stTime) / TimeSpan.TicksPerMillisecond
             interval = paintInterval - elapsed
             If interval > 1 Then
                 Thread.Sleep(interval)
