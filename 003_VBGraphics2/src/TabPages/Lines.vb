@@ -14,8 +14,8 @@ Public Class Lines
         Dim page As New SGNode
         page.addChild(createDashSection)
         page.addChild(createCapSection)
-        page.addChild(createFooSection)
-        page.addChild(createBarSection)
+        page.addChild(createJoinSection)
+        page.addChild(createEmptySection)
         createPage = page
     End Function
 
@@ -116,7 +116,7 @@ Public Class Lines
     ''' Three two-segment paths each bend through a right angle, so the pen's LineJoin shapes the
     ''' corner, where the 20-unit width makes the difference show.
     ''' </summary>
-    Private Shared Function createFooSection() As SGNode
+    Private Shared Function createJoinSection() As SGNode
         Dim section As SGNode = New SGNode(New SGVRectangle(0, 0, 350, 220))
         section.transform.Translate(5, 230)
         Dim temp As SGVLinePath
@@ -160,15 +160,14 @@ Public Class Lines
         temp.pen = linePen
         section.addChild(New SGNode(temp))
 
-        createFooSection = section
+        createJoinSection = section
     End Function
 
-    Private Shared Function createBarSection() As SGNode
+    Private Shared Function createEmptySection() As SGNode
         Dim section As SGNode = New SGNode(New SGVRectangle(0, 0, 350, 220))
         section.transform.Translate(360, 230)
-        Dim temp As SGVisual
 
-        createBarSection = section
+        createEmptySection = section
     End Function
 
 End Class
